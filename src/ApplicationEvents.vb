@@ -49,6 +49,7 @@ Module ApplicationEvents
                 End If
             End If
 
+            f.Show()
             InstallDriver(DevPath, Param_Q)
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Critical)
