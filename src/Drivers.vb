@@ -19,14 +19,14 @@ Friend Module Drivers
     Private Const UNINSTALL_SUBKEY_2 As String = "Software\\Microsoft\\Windows\\CurrentVersion\\Uninstall\\FTDICOMM"
 
     Public Declare Ansi Function SetupCopyOEMInf Lib "setupapi.dll" Alias "SetupCopyOEMInfA" ( _
-        ByVal SourceInfFileName As String, _
-        ByVal OEMSourceMediaLocation As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal SourceInfFileName As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal OEMSourceMediaLocation As String, _
         ByVal OEMSourceMediaType As Integer, _
         ByVal CopyStyle As Integer, _
-        ByVal DestinationFileName As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal DestinationFileName As String, _
         ByVal DestinationInfFileNameSize As Integer, _
         ByVal RequiredSize As Integer, _
-        ByVal DestinationInFileNameComponent As String) As Boolean
+        <MarshalAs(UnmanagedType.LPStr)> ByVal DestinationInFileNameComponent As String) As Boolean
 
     ''' <summary>
     ''' Removal is wanted if either uninstall key has a non-empty UninstallString and the
