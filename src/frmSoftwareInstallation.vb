@@ -37,10 +37,9 @@ Public Class frmSoftwareInstallation
                             End Select
                         Case 6
                             Select Case version.Version.Minor
-                                Case 0 ' Windows Vista
+                                Case 0, 1 ' Windows Vista, Windows 7
                                     Me.picWindowsVista.BringToFront()
                                     Me.lblSelect.Text = "Select ""Install this driver software anyway"""
-                                Case 1 ' Windows 7
                             End Select
                     End Select
             End Select
