@@ -45,6 +45,7 @@ Friend Module Drivers
                     Path = Key.GetValue("DisplayName", "")
                     If Path = DEVICE_NAME & " Drivers" Then Remove = True
                 End If
+                Key.Close()
             End If
 
             Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(UNINSTALL_SUBKEY_2)
@@ -55,6 +56,7 @@ Friend Module Drivers
                     Path = Key.GetValue("DisplayName", "")
                     If Path = DEVICE_NAME & " Drivers" Then Remove = True
                 End If
+                Key.Close()
             End If
 
             SysDir = Environment.GetFolderPath(Environment.SpecialFolder.System)
@@ -64,7 +66,7 @@ Friend Module Drivers
             If DriverExists Then
                 DriverVer = FileVersionInfo.GetVersionInfo(Path)
                 ' If Previous version of drivers installed - uninstall
-                If DriverVer.FileMajorPart <= 2 And DriverVer.FileMinorPart <= 6 And DriverVer.FileBuildPart < 0 Then
+                If New Version(DriverVer.FileMajorPart, DriverVer.FileMinorPart, DriverVer.FileBuildPart) < New Version(2, 6, 0) Then
                     Remove = True
                 End If
             End If
@@ -76,7 +78,9 @@ Friend Module Drivers
                              " drivers to install updated versions." & vbCrLf & vbCrLf & _
                              "The 'FTDI Uninstaller' will now run.", MsgBoxStyle.Information)
                 ' The command has two quoted parts, the uninstaller and its INI, both in
-                ' DriverPath. With C:\Drv it is "C:\Drv\FTDIUNIN.EXE" "C:\Drv\FTDIUN2K.INI".
+                ' DriverPath, or in the executable's folder when DriverPath is empty. With C:\Drv it is
+                ' "C:\Drv\FTDIUNIN.EXE" "C:\Drv\FTDIUN2K.INI".
+                If DriverPath = "" Then DriverPath = System.IO.Path.GetDirectoryName(Application.ExecutablePath)
                 UninstallProg = """" & DriverPath & "\FTDIUNIN.EXE"" """ & DriverPath & "\" & GetUninstallINIFileName() & """"
                 ' Waiting until the uninstaller exits keeps removal finished before the install
                 ' starts.
@@ -160,6 +164,7 @@ Friend Module Drivers
                         End If
                     End If
                 End If
+                Key.Close()
             End If
 
             Key = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(UNINSTALL_SUBKEY_2)
@@ -176,6 +181,8 @@ Friend Module Drivers
             End If
         Catch ex As Exception
 
+        Finally
+            If Key IsNot Nothing Then Key.Close()
         End Try
 
         ' If not found in registry then use default

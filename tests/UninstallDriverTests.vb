@@ -1,4 +1,6 @@
 Imports System.IO
+Imports System.Reflection
+Imports System.Reflection.Emit
 Imports System.Windows.Forms
 Imports Microsoft.Win32
 Imports Xunit
@@ -47,25 +49,13 @@ Public Class UninstallDriverTests
         End Using
     End Function
 
-    ' UninstallDriver runs in an application domain of its own, as in a setup process of its own:
-    ' Mono keeps the registry keys that a domain leaves open, as UninstallDriver does, unchanged
-    ' when another process changes them.
+    ' Runs UninstallDriver on the stand-in driver folder and returns the messages it showed.
     Private Shared Function Uninstall() As String()
-        Dim domain = AppDomain.CreateDomain("setup", Nothing, New AppDomainSetup With {.ApplicationBase = Path.GetDirectoryName(GetType(UninstallDriverTests).Assembly.Location)})
-        Try
-            domain.DoCallBack(AddressOf UninstallInDomain)
-            Return CType(domain.GetData("shown"), String())
-        Finally
-            AppDomain.Unload(domain)
-        End Try
-    End Function
-
-    Private Shared Sub UninstallInDomain()
         Using answerer As New DialogAnswerer(DialogResult.OK)
             QuaraNix.UninstallDriver(DriverFolder)
-            AppDomain.CurrentDomain.SetData("shown", answerer.Shown.ToArray())
+            Return answerer.Shown.ToArray()
         End Using
-    End Sub
+    End Function
 
     <Fact>
     Public Sub OutdatedDriversAreRemovedThroughTheUninstaller()
@@ -90,5 +80,52 @@ Public Class UninstallDriverTests
         Assert.Empty(Uninstall())
         Assert.True(KeyExists("FTD2XX"))
         Assert.True(KeyExists("FTDICOMM"))
+    End Sub
+
+    ' Under Mono the system folder is "", so ftdibus.sys is looked for in Drivers under the current
+    ' folder. The driver file here is an empty library that carries only a version.
+    <Theory>
+    <InlineData(2, 5, 99, False)>
+    <InlineData(2, 6, 0, True)>
+    Public Sub DriverFileOlderThan260IsRemovedThroughTheUninstaller(ByVal major As Integer, ByVal minor As Integer, ByVal build As Integer, ByVal kept As Boolean)
+        SetKey("FTDICOMM", "FTDIUNIN.EXE", "Other Drivers")
+        Dim folder = Path.Combine(Path.GetTempPath(), "quaranix-" & Guid.NewGuid().ToString("N"))
+        Dim driver = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("ftdibus") With {.Version = New Version(major, minor, build)}, AssemblyBuilderAccess.Save, Path.Combine(folder, "Drivers"))
+        driver.DefineDynamicModule("ftdibus", "ftdibus.sys")
+        driver.DefineVersionInfoResource()
+        Directory.CreateDirectory(Path.Combine(folder, "Drivers"))
+        driver.Save("ftdibus.sys")
+        Dim current = Environment.CurrentDirectory
+        Environment.CurrentDirectory = folder
+        Try
+            Uninstall()
+        Finally
+            Environment.CurrentDirectory = current
+            Directory.Delete(folder, True)
+        End Try
+        Assert.Equal(kept, KeyExists("FTDICOMM"))
+    End Sub
+
+    ' Setup runs from a copy of its folder that also holds the driver files, with no -P, on an
+    ' older system: setarch makes Mono report a 2.6 kernel, and xdotool answers the message boxes.
+    <Fact>
+    Public Sub WithNoFolderSetupRunsTheUninstallerBesideItself()
+        SetKey("FTDICOMM", "FTDIUNIN.EXE", "Calmeren Drivers")
+        Dim folder = Path.Combine(Path.GetTempPath(), "quaranix-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        For Each name In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory).Concat(Directory.GetFiles(DriverFolder))
+            File.Copy(name, Path.Combine(folder, Path.GetFileName(name)), True)
+        Next
+        Dim start As New ProcessStartInfo("setarch", "--uname-2.6 mono """ & Path.Combine(folder, "QuaraNix.exe") & """") With {.UseShellExecute = False}
+        start.EnvironmentVariables("SETUPAPI_DRIVER_STORE") = folder
+        Using p = Process.Start(start)
+            For tries = 1 To 30
+                If p.WaitForExit(1000) Then Exit For
+                Process.Start("xdotool", "key Return").WaitForExit()
+            Next
+            If Not p.HasExited Then p.Kill()
+        End Using
+        Directory.Delete(folder, True)
+        Assert.False(KeyExists("FTDICOMM"))
     End Sub
 End Class
