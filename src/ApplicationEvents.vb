@@ -5,13 +5,12 @@ Module ApplicationEvents
     Public Sub Main()
         Try
             Dim CommandLine As String, Arguments() As String, Argument As String
-            Dim Temp As String, DevPath As String, Param_P As Boolean, Param_Q As Boolean
+            Dim DevPath As String, Param_P As Boolean, Param_Q As Boolean
 
             ' Arguments are split on single spaces, so a quoted path with spaces arrives in pieces
             ' and is put back together below.
             CommandLine = Command() ' Returns everything after the command
-            Temp = " "
-            Arguments = CommandLine.Split(Temp.ToCharArray)
+            Arguments = CommandLine.Split(" "c)
             Param_Q = False
             Param_P = False
             DevPath = ""
@@ -24,7 +23,7 @@ Module ApplicationEvents
                         If UCase(Left(Argument, 3)) = "-P""" And Not Param_P Then Param_P = True
                     Case "-Q"
                         ' An exact -Q is ignored while a quoted path is still being collected.
-                        If UCase(Argument) = UCase("-Q") And Not Param_P Then Param_Q = True
+                        If UCase(Argument) = "-Q" And Not Param_P Then Param_Q = True
                 End Select
 
                 If Param_P Then
