@@ -72,11 +72,9 @@ Friend Module Drivers
             End If
 
             If Remove Then
-                Dim res As DialogResult
-
-                res = MsgBox("Calmeren Setup needs to uninstall the " & DEVICE_NAME & _
-                             " drivers to install updated versions." & vbCrLf & vbCrLf & _
-                             "The 'FTDI Uninstaller' will now run.", MsgBoxStyle.Information)
+                MsgBox("Calmeren Setup needs to uninstall the " & DEVICE_NAME & _
+                       " drivers to install updated versions." & vbCrLf & vbCrLf & _
+                       "The 'FTDI Uninstaller' will now run.", MsgBoxStyle.Information)
                 ' The command has two quoted parts, the uninstaller and its INI, both in
                 ' DriverPath, or in the executable's folder when DriverPath is empty. With C:\Drv it is
                 ' "C:\Drv\FTDIUNIN.EXE" "C:\Drv\FTDIUN2K.INI".
@@ -95,7 +93,7 @@ Friend Module Drivers
     ''' The INF is looked up in DriverPath, or in the executable's folder when DriverPath is empty.
     ''' </summary>
     Sub InstallDriver(Optional ByVal DriverPath As String = "", Optional ByVal Quiet As Boolean = False)
-        Dim DriverFileName As String, FolderDialog As FolderBrowserDialog, Path As String, Result As DialogResult
+        Dim DriverFileName As String, FolderDialog As FolderBrowserDialog, Result As DialogResult
 
         Try
             DriverFileName = "ftdibus.inf"
@@ -109,7 +107,6 @@ Friend Module Drivers
             End If
 
             If Not File.Exists(DriverFileName) Then
-                Path = ""
                 FolderDialog.Description = "Could not locate " & DEVICE_NAME & " drivers. " _
                                              & "Select a directory that contains " & DEVICE_NAME & " drivers."
                 FolderDialog.RootFolder = Environment.SpecialFolder.Desktop
