@@ -23,10 +23,10 @@ Friend Module Drivers
         <MarshalAs(UnmanagedType.LPStr)> ByVal OEMSourceMediaLocation As String, _
         ByVal OEMSourceMediaType As Integer, _
         ByVal CopyStyle As Integer, _
-        <MarshalAs(UnmanagedType.LPStr)> ByVal DestinationFileName As String, _
+        <MarshalAs(UnmanagedType.LPStr)> ByVal DestinationInfFileName As String, _
         ByVal DestinationInfFileNameSize As Integer, _
         ByVal RequiredSize As Integer, _
-        <MarshalAs(UnmanagedType.LPStr)> ByVal DestinationInFileNameComponent As String) As Boolean
+        <MarshalAs(UnmanagedType.LPStr)> ByVal DestinationInfFileNameComponent As String) As Boolean
 
     ''' <summary>
     ''' Removal is wanted if either uninstall key has a non-empty UninstallString and the
